@@ -1,0 +1,77 @@
+<TestFixture>
+Public Class ServerTests
+
+    <SetUp>
+    Public Sub StartServer()
+        Dialogs.Reset()
+        Server.Start()
+    End Sub
+
+    <Test>
+    Public Sub LoginAcceptedSavesUserAndArmsTracking()
+        Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
+            app.Login()
+            Assert.That(File.ReadAllLines("userconfig.txt"), [Is].EqualTo({"pilot1", "secret1"}))
+            Assert.That(app.Form.butStart.Text, [Is].EqualTo("STOP"))
+            Assert.That(app.Form.Timer1.Enabled, [Is].True)
+            StringAssert.Contains("Login OK", app.Log)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub LoginRefusedOrServerDownDoesNotTrack()
+        Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
+            app.Login(pass:="wrong")
+            Assert.That(Dialogs.Shown, [Is].EqualTo({"Incorrect username and/or password"}))
+            StringAssert.Contains("Login failure", app.Log)
+            Server.Stop()
+            app.Login()
+            Assert.That(Dialogs.Shown.Last(), [Is].EqualTo("Server timeout"))
+            Assert.That(app.Form.Timer1.Enabled, [Is].False)
+            Assert.That(app.Form.butStart.Text, [Is].EqualTo("S T A R T"))
+            Assert.That(File.Exists("userconfig.txt"), [Is].False)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub NewerVersionIsOfferedAndDeclined()
+        Server.Start("3.00")
+        Dialogs.Reset("No")
+        Using app As New App("simulator.txt", Nothing)
+            Assert.That(Dialogs.Shown, [Is].EqualTo({"An update is available. Update now?"}))
+            StringAssert.Contains(".... update declined.", app.Log)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub PositionReportAndFlightReportReachTheServer()
+        Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
+            app.Login()
+            app.Tick()
+            StringAssert.Contains("lat2=47.4490" + vbLf + "lon2=-122.3093", File.ReadAllText(Path.Combine(Server.Dir, "posreps.txt")).Replace(vbCr, ""))
+            app.Form.Button1.PerformClick()
+            Assert.That(app.Form.panel_SendFlightReport.Visible, [Is].True)
+            app.Form.txtPirep.Text = "Smooth ride"
+            app.Form.but_SendFlightReport.PerformClick()
+            StringAssert.Contains("Flight report was received.", app.Log)
+            Dim report = File.ReadAllText(Path.Combine(Server.Dir, "reports", "1.txt"))
+            StringAssert.Contains("pirep=Smooth ride", report)
+            StringAssert.Contains("aircraft=Boeing 737-800", report)
+            Assert.That(app.Form.panel_SendFlightReport.Visible, [Is].False)
+            Assert.That(app.Form.butStart.Text, [Is].EqualTo("S T A R T"))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub FlightReportOfUnknownUserGetsServersMessage()
+        Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
+            app.Login()
+            app.Tick()
+            File.WriteAllText(Path.Combine(Server.Dir, "users.txt"), "")
+            app.Form.Button1.PerformClick()
+            app.Form.but_SendFlightReport.PerformClick()
+            Assert.That(Dialogs.Shown, [Is].EqualTo({"Server Response: Flight report refused: unknown user or password."}))
+            Assert.That(app.Form.panel_SendFlightReport.Visible, [Is].False)
+        End Using
+    End Sub
+End Class
