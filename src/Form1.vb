@@ -277,6 +277,7 @@ Public Class Form1
                     butStart.Text = "S T A R T"
                     Timer1.Enabled = False
                     Phase = 0
+                    Exit Sub
                 Else
                     ' Flag for flight report
                     panel_SendFlightReport.Left = 12
@@ -908,6 +909,7 @@ Public Class Form1
         If crashed.Value = 1 And CrashFlag = 0 Then
 
             CrashFlag = 1
+            Phase = 8
             log("Crash: " + PlaneLat.ToString("f4") + ", " + PlaneLon.ToString("f4"), True)
         End If
         If (CrashFlag = 0 And dst > 5 And RefuelFlag > 0) Then   ' Catch slew

@@ -50,7 +50,7 @@ Public Class ServerTests
             app.Tick()
             StringAssert.Contains("lat2=47.4490" + vbLf + "lon2=-122.3093", File.ReadAllText(Path.Combine(Server.Dir, "posreps.txt")).Replace(vbCr, ""))
             app.Form.Button1.PerformClick()
-            Assert.That(app.Form.panel_SendFlightReport.Visible, [Is].True)
+            Assert.That(app.Form.panel_SendFlightReport.Left, [Is].EqualTo(12))
             app.Form.txtPirep.Text = "Smooth ride"
             app.Form.but_SendFlightReport.PerformClick()
             StringAssert.Contains("Flight report was received.", app.Log)
