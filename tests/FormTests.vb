@@ -67,6 +67,21 @@ Public Class FormTests
     End Sub
 
     <Test>
+    Public Sub ClosingAsksAndPutsTheBrowserSoundBack()
+        Const sound = "HKEY_CURRENT_USER\AppEvents\Schemes\Apps\Explorer\Navigating\.Current"
+        Microsoft.Win32.Registry.SetValue(sound, "", "click.wav")
+        Dim app As New App("simulator.txt", Nothing)
+        Assert.That(Microsoft.Win32.Registry.GetValue(sound, "", Nothing), [Is].Empty)
+        Dialogs.Reset("No", "Yes")
+        app.Form.Close()
+        Assert.That(app.Form.IsDisposed, [Is].False)
+        app.Form.Close()
+        Assert.That(Dialogs.Shown, [Is].EqualTo({"Are you certain you want to close this program?", "Are you certain you want to close this program?"}))
+        Assert.That(app.Form.IsDisposed, [Is].True)
+        Assert.That(Microsoft.Win32.Registry.GetValue(sound, "", Nothing), [Is].EqualTo("click.wav"))
+    End Sub
+
+    <Test>
     Public Sub CustomMessageBoxReturnsClickedButtonText()
         Dialogs.Reset("Beta")
         Assert.That(CustomMessageBox.Show({"Alpha", "Beta"}, "Pick one", "Choice"), [Is].EqualTo("Beta"))

@@ -109,6 +109,8 @@ Public Class Server
             File.Copy(Path.Combine(App.Bin, name), Path.Combine(Dir, name), True)
         Next
         File.WriteAllText(Path.Combine(Dir, "version.txt"), version)
+        File.Delete(Path.Combine(Dir, "posreps.txt"))
+        If Directory.Exists(Path.Combine(Dir, "reports")) Then Directory.Delete(Path.Combine(Dir, "reports"), True)
         If running IsNot Nothing Then Return
         running = Process.Start(New ProcessStartInfo("mono", "FlightLogServer.exe 80 flightlog.example") With {.WorkingDirectory = Dir, .UseShellExecute = False, .RedirectStandardOutput = True})
         running.StandardOutput.ReadLine()

@@ -31,6 +31,11 @@ Public Class ServerTests
             Assert.That(app.Form.butStart.Text, [Is].EqualTo("S T A R T"))
             Assert.That(File.Exists("userconfig.txt"), [Is].False)
         End Using
+        Server.Start()
+        Using app As New App("serverconfig.txt", "http://127.0.0.1/nothere.php", "simulator.txt", Nothing)
+            app.Login()
+            Assert.That(Dialogs.Shown.Last(), [Is].EqualTo("The server has denied your request with the following message: Not found."))
+        End Using
     End Sub
 
     <Test>
@@ -48,7 +53,10 @@ Public Class ServerTests
         Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
             app.Login()
             app.Tick()
-            StringAssert.Contains("lat2=47.4490" + vbLf + "lon2=-122.3093", File.ReadAllText(Path.Combine(Server.Dir, "posreps.txt")).Replace(vbCr, ""))
+            app.Tick()
+            Dim posreps = File.ReadAllText(Path.Combine(Server.Dir, "posreps.txt")).Replace(vbCr, "")
+            StringAssert.Contains("lat2=47.4490" + vbLf + "lon2=-122.3093", posreps)
+            Assert.That(posreps.Split({"user=pilot1"}, StringSplitOptions.None).Length, [Is].EqualTo(2), "one report in 30 s")
             app.Form.Button1.PerformClick()
             Assert.That(app.Form.panel_SendFlightReport.Left, [Is].EqualTo(12))
             app.Form.txtPirep.Text = "Smooth ride"
