@@ -1,12 +1,11 @@
 ' Flights flown through Form1's Timer1, the simulator file rewritten between ticks.
 <TestFixture>
 Public Class FlightTests
+    Inherits WithServer
     Private lat As Double
 
     <SetUp>
-    Public Sub StartServer()
-        Dialogs.Reset()
-        Server.Start()
+    Public Sub Parked()
         lat = 47.449
     End Sub
 

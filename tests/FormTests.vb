@@ -1,11 +1,6 @@
 <TestFixture>
 Public Class FormTests
-
-    <SetUp>
-    Public Sub StartServer()
-        Dialogs.Reset()
-        Server.Start()
-    End Sub
+    Inherits WithServer
 
     <Test>
     Public Sub StartWithoutSimulatorIsRedAndReconnectsByClickAndTimer3()

@@ -124,6 +124,15 @@ Public Class Server
     End Sub
 End Class
 
+' Each test starts with the server up and no answers queued.
+Public MustInherit Class WithServer
+    <SetUp>
+    Public Sub StartServer()
+        Dialogs.Reset()
+        Server.Start()
+    End Sub
+End Class
+
 <SetUpFixture>
 Public Class Session
     <OneTimeTearDown>

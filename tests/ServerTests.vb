@@ -1,11 +1,6 @@
 <TestFixture>
 Public Class ServerTests
-
-    <SetUp>
-    Public Sub StartServer()
-        Dialogs.Reset()
-        Server.Start()
-    End Sub
+    Inherits WithServer
 
     <Test>
     Public Sub LoginAcceptedSavesUserAndArmsTracking()
