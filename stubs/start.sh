@@ -3,11 +3,10 @@
 # unless DISPLAY is set), from the program's output folder, where simulator.txt lies.
 set -e
 cd "$(dirname "$0")/.."
-dotnet build fsACARS.slnx -nologo -v q
-# The update check's host name points at the airline's server stand-in on this machine.
-grep -q "flightlog.example" /etc/hosts || echo "127.0.0.1 flightlog.example" >> /etc/hosts
-export DISPLAY="${DISPLAY:-:99}" MONO_BROWSER_ENGINE=webkit MONO_IOMAP=all
-[ -e "/tmp/.X11-unix/X${DISPLAY#:}" ] || { Xvfb "$DISPLAY" -screen 0 1280x1024x24 >/dev/null 2>&1 & sleep 1; }
-(cd stubs/FlightLogServer/bin/Debug/net48 && exec mono FlightLogServer.exe 80 flightlog.example) &
-trap 'kill $! 2>/dev/null' EXIT
+source stubs/setup.sh
+# Windows holds the browser's navigation sound that Form1 reads and puts back; Mono's registry
+# starts empty, so it is given the value Windows sets when it is missing.
+sound=~/.mono/registry/CurrentUser/appevents/schemes/apps/explorer/navigating/.current
+[ -f "$sound/values.xml" ] || { mkdir -p "$sound"; printf '<values>\n<value name=""\ntype="string">%s</value>\n</values>\n' 'C:\Windows\media\Windows Navigation Start.wav' > "$sound/values.xml"; }
+(cd stubs/FlightLogServer/bin/Debug/net48 && exec mono FlightLogServer.exe 80 flightlog.example) & pids+=($!)
 cd src/bin/Debug/net48 && mono fsACARS.exe

@@ -135,6 +135,14 @@ End Class
 
 <SetUpFixture>
 Public Class Session
+    ' Windows holds the browser's navigation sound that Form1 reads and puts back; Mono's registry
+    ' starts empty, so it is given the value Windows sets when it is missing.
+    <OneTimeSetUp>
+    Public Sub BrowserSound()
+        Const sound = "HKEY_CURRENT_USER\AppEvents\Schemes\Apps\Explorer\Navigating\.Current"
+        If Microsoft.Win32.Registry.GetValue(sound, "", Nothing) Is Nothing Then Microsoft.Win32.Registry.SetValue(sound, "", "C:\Windows\media\Windows Navigation Start.wav")
+    End Sub
+
     <OneTimeTearDown>
     Public Sub StopServer()
         Server.Stop()
