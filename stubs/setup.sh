@@ -1,7 +1,7 @@
 # Sourced by stubs/start.sh and tests/run.sh (from the project's root): builds everything and
 # readies this machine for the program. Background processes added to pids end with the script.
 pids=()
-trap 'kill "${pids[@]}" 2>/dev/null' EXIT
+trap 'kill "${pids[@]}" 2>/dev/null || true' EXIT
 dotnet build fsACARS.slnx -nologo -v q
 # The host names fixed in the code (the update check, the updater's FTP server) point at the
 # stand-ins on this machine; each name is looked for on its own.
