@@ -98,10 +98,12 @@ Public Class Dialogs
     End Sub
 End Class
 
-' The airline's server stand-in, started from a copy of its data in a folder of its own.
+' The airline's server stand-in, started from a copy of its data in a folder of its own, and beside
+' it the maker's FTP server (Debian's pyftpdlib) serving the updater stand-in with updater()'s login.
 Public Class Server
     Public Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "flightlog-" + Guid.NewGuid().ToString("N"))
     Private Shared running As Process
+    Private Shared ftp As Process
 
     Public Shared Sub Start(Optional version As String = "2.97")
         Directory.CreateDirectory(Dir)
@@ -111,16 +113,32 @@ Public Class Server
         File.WriteAllText(Path.Combine(Dir, "version.txt"), version)
         File.Delete(Path.Combine(Dir, "posreps.txt"))
         If Directory.Exists(Path.Combine(Dir, "reports")) Then Directory.Delete(Path.Combine(Dir, "reports"), True)
+        If ftp Is Nothing Then
+            Dim folder = Directory.CreateDirectory(Path.Combine(Dir, "ftp")).FullName
+            File.Copy(Path.Combine(App.Bin, "fsacarsUpdater.exe"), Path.Combine(folder, "fsacarsUpdater.exe"), True)
+            ftp = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 21 -u UPDATE_FTP_USER -P UPDATE_FTP_PASSWORD -d " + folder) With {.UseShellExecute = False, .RedirectStandardError = True})
+            Do Until ftp.StandardError.ReadLine().Contains("starting FTP server")
+            Loop
+        End If
         If running IsNot Nothing Then Return
         running = Process.Start(New ProcessStartInfo("mono", "FlightLogServer.exe 80 flightlog.example") With {.WorkingDirectory = Dir, .UseShellExecute = False, .RedirectStandardOutput = True})
         running.StandardOutput.ReadLine()
     End Sub
 
     Public Shared Sub [Stop]()
-        If running Is Nothing Then Return
-        running.Kill()
-        running.WaitForExit()
-        running = Nothing
+        Halt(running)
+        StopFtp()
+    End Sub
+
+    Public Shared Sub StopFtp()
+        Halt(ftp)
+    End Sub
+
+    Private Shared Sub Halt(ByRef server As Process)
+        If server Is Nothing Then Return
+        server.Kill()
+        server.WaitForExit()
+        server = Nothing
     End Sub
 End Class
 

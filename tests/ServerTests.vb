@@ -44,6 +44,25 @@ Public Class ServerTests
     End Sub
 
     <Test>
+    Public Sub UpdateAcceptedFetchesTheUpdaterOverFtpAndStartsIt()
+        Server.Start("3.00")
+        Dialogs.Reset("Yes")
+        Using app As New App("simulator.txt", Nothing)
+            Assert.That(Dialogs.Shown.Last(), [Is].EqualTo("Initalizing....PLEASE WAIT"))
+            Assert.That(File.ReadAllBytes("fsacarsUpdater.exe"), [Is].EqualTo(File.ReadAllBytes(Path.Combine(App.Bin, "fsacarsUpdater.exe"))))
+            Assert.That(New Constraints.ActualValueDelegate(Of Boolean)(Function() File.Exists("updater.log")), [Is].True.After(10000, 100), "the updater ran")
+            StringAssert.StartsWith("fsacarsUpdater ran at ", File.ReadAllText("updater.log"))
+        End Using
+        Server.StopFtp()
+        Dialogs.Reset("Yes")
+        Using app As New App("simulator.txt", Nothing)
+            StringAssert.Contains(":Unable to connect to the remote server", app.SessionLog)
+            Assert.That(File.Exists("fsacarsUpdater.exe"), [Is].False)
+            Assert.That(File.Exists("updater.log"), [Is].False)
+        End Using
+    End Sub
+
+    <Test>
     Public Sub PositionReportAndFlightReportReachTheServer()
         Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
             app.Login()
