@@ -32,6 +32,7 @@ Public Module CustomMessageBox
         dlg.Height = 100
         ' Blocks until the dialog closes, so result is final when returned.
         dlg.ShowDialog()
+        dlg.Dispose()
         Return result
     End Function
 End Module

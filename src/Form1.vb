@@ -283,6 +283,7 @@ Public Class Form1
                     panel_SendFlightReport.Left = 12
                     panel_SendFlightReport.Top = 12
                     panel_SendFlightReport.Visible = True
+                    panel_SendFlightReport.Enabled = True
                     txtPirep.Text = "Comments (optional):"
                     FlightReporter()
                     Phase = 0   ' Set aircraft to off line
@@ -773,6 +774,11 @@ Public Class Form1
                 End If
 
                 lso_count += 1
+                If lso_count > UBound(lso_lat) Then
+                    ReDim Preserve lso_lat(2 * lso_count)
+                    ReDim Preserve lso_lon(2 * lso_count)
+                    ReDim Preserve lso_radalt(2 * lso_count)
+                End If
                 lso_lat(lso_count) = PlaneLat
                 lso_lon(lso_count) = PlaneLon
                 lso_radalt(lso_count) = playerAltitudeAGL
@@ -1112,7 +1118,7 @@ Public Class Form1
         '
         Dim writer As New System.IO.StreamWriter("userconfig.txt", False)
         writer.WriteLine(uname)
-        writer.WriteLine(upass)
+        writer.WriteLine(Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(upass), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
         writer.Close()
 
     End Sub
@@ -1120,7 +1126,7 @@ Public Class Form1
     Private Sub ParseUserFile()
         ' Retrieve username
         ' First line is username
-        ' Second line is password
+        ' Second line is password, protected for the current user
         Dim cnt As Short = 0
         Dim reader As System.IO.StreamReader
 
@@ -1135,7 +1141,13 @@ Public Class Form1
         Dim input As String = reader.ReadLine
         Do Until input Is Nothing
             If cnt = 0 Then txtUsername.Text = input
-            If cnt = 1 Then txtPassword.Text = input
+            If cnt = 1 Then
+                Try
+                    txtPassword.Text = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(input), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+                Catch
+                    txtPassword.Text = input    ' saved in clear text by an earlier version
+                End Try
+            End If
             input = reader.ReadLine
             cnt += 1
         Loop
@@ -1837,7 +1849,7 @@ Public Class Form1
         datastr = datastr + "&refuel=" & RefuelFlag
         datastr = datastr + "&nofuel=" & ZeroFuel
         datastr = datastr + "&version=2.97"
-        datastr = datastr + "&pirep=" + txtPirep.Text
+        datastr = datastr + "&pirep=" + Uri.EscapeDataString(txtPirep.Text)
         datastr = datastr + "&auth=" + urlAuth
 
         datastr = datastr + "&timoday=" + DayNight
@@ -1945,7 +1957,7 @@ Public Class Form1
             Do While WebBrowser1.DocumentText = "nullpirep"
                 If DateDiff(DateInterval.Second, TestTimer, Now) > 6 Then
                     MsgBox("Server timeout ")
-
+                    panel_SendFlightReport.Enabled = True
                     Exit Sub
                 End If
                 Application.DoEvents()

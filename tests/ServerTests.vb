@@ -6,10 +6,16 @@ Public Class ServerTests
     Public Sub LoginAcceptedSavesUserAndArmsTracking()
         Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
             app.Login()
-            Assert.That(File.ReadAllLines("userconfig.txt"), [Is].EqualTo({"pilot1", "secret1"}))
+            Dim saved = File.ReadAllLines("userconfig.txt")
+            Assert.That(saved(0), [Is].EqualTo("pilot1"))
+            StringAssert.DoesNotContain("secret1", saved(1), "the password is not kept in clear text")
             Assert.That(app.Form.butStart.Text, [Is].EqualTo("STOP"))
             Assert.That(app.Form.Timer1.Enabled, [Is].True)
             StringAssert.Contains("Login OK", app.Log)
+            Using again As New Form1()
+                again.Show()
+                Assert.That(again.txtPassword.Text, [Is].EqualTo("secret1"))
+            End Using
         End Using
     End Sub
 
@@ -73,11 +79,11 @@ Public Class ServerTests
             Assert.That(posreps.Split({"user=pilot1"}, StringSplitOptions.None).Length, [Is].EqualTo(2), "one report in 30 s")
             app.Form.Button1.PerformClick()
             Assert.That(app.Form.panel_SendFlightReport.Left, [Is].EqualTo(12))
-            app.Form.txtPirep.Text = "Smooth ride"
+            app.Form.txtPirep.Text = "Smooth ride & on time"
             app.Form.but_SendFlightReport.PerformClick()
             StringAssert.Contains("Flight report was received.", app.Log)
             Dim report = File.ReadAllText(Path.Combine(Server.Dir, "reports", "1.txt"))
-            StringAssert.Contains("pirep=Smooth ride", report)
+            StringAssert.Contains("pirep=Smooth ride & on time" + Environment.NewLine, report)
             StringAssert.Contains("aircraft=Boeing 737-800", report)
             Assert.That(app.Form.panel_SendFlightReport.Visible, [Is].False)
             Assert.That(app.Form.butStart.Text, [Is].EqualTo("S T A R T"))
@@ -85,14 +91,20 @@ Public Class ServerTests
     End Sub
 
     <Test>
-    Public Sub FlightReportOfUnknownUserGetsServersMessage()
+    Public Sub FlightReportTimeoutCanBeResentAndUnknownUserGetsServersMessage()
         Using app As New App("serverconfig.txt", Nothing, "simulator.txt", Nothing)
             app.Login()
             app.Tick()
-            File.WriteAllText(Path.Combine(Server.Dir, "users.txt"), "")
+            Server.Stop()
             app.Form.Button1.PerformClick()
             app.Form.but_SendFlightReport.PerformClick()
-            Assert.That(Dialogs.Shown, [Is].EqualTo({"Server Response: Flight report refused: unknown user or password."}))
+            Assert.That(Dialogs.Shown, [Is].EqualTo({"Server timeout "}))
+            Assert.That(app.Form.panel_SendFlightReport.Enabled, [Is].True)
+            Server.Start()
+            File.WriteAllText(Path.Combine(Server.Dir, "users.txt"), "")
+            Dialogs.Reset("Yes")
+            app.Form.but_SendFlightReport.PerformClick()
+            Assert.That(Dialogs.Shown, [Is].EqualTo({"You may be re-submitting the same flight report. Are you sure you want to do this?.", "Server Response: Flight report refused: unknown user or password."}))
             Assert.That(app.Form.panel_SendFlightReport.Visible, [Is].False)
         End Using
     End Sub
