@@ -250,7 +250,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles butStart.Click
+    Private Sub butStart_Click(sender As Object, e As EventArgs) Handles butStart.Click
 
         UserName = txtUsername.Text
         UserPass = txtPassword.Text
@@ -272,8 +272,8 @@ Public Class Form1
                 Exit Sub
 
             ElseIf Phase = 8 Then
-                Dim JNK = MsgBox("Crash detected: to log this flight press Yes, otherwise press No", vbYesNo, "Log This Flight?")
-                If JNK <> vbYes Then
+                Dim response = MsgBox("Crash detected: to log this flight press Yes, otherwise press No", vbYesNo, "Log This Flight?")
+                If response <> vbYes Then
                     butStart.Text = "S T A R T"
                     Timer1.Enabled = False
                     Phase = 0
@@ -292,8 +292,8 @@ Public Class Form1
                     Exit Sub
                 End If
             Else
-                Dim JNK = MsgBox("If you end the flight now you will not be able to log your flight. Are you sure?", vbYesNo, "Stop Flight?")
-                If JNK = vbYes Then
+                Dim response = MsgBox("If you end the flight now you will not be able to log your flight. Are you sure?", vbYesNo, "Stop Flight?")
+                If response = vbYes Then
                     butStart.Text = "S T A R T"
                     butStart.BackColor = Color.Green
                     Timer1.Enabled = False
@@ -1493,7 +1493,7 @@ Public Class Form1
 
     End Function    ' CalcDist()
 
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
         ' Enable flag for flight report
         panel_SendFlightReport.Left = 12
@@ -1754,8 +1754,8 @@ Public Class Form1
 
 
         If pirepPressFlag = True Then
-            Dim rss As MsgBoxResult = MsgBox("You may be re-submitting the same flight report. Are you sure you want to do this?.", MsgBoxStyle.YesNo, "Resend Flight Report?")
-            If rss = vbNo Then Exit Sub
+            Dim response As MsgBoxResult = MsgBox("You may be re-submitting the same flight report. Are you sure you want to do this?.", MsgBoxStyle.YesNo, "Resend Flight Report?")
+            If response = vbNo Then Exit Sub
         End If
         panel_SendFlightReport.Enabled = False
         ProgressBar1.Value = 0
