@@ -468,7 +468,7 @@ Public Class Form1
         PlaneOEW = playerOEWeight.Value / 256
         PlaneLat = playerLatitude.Value * 90.0 / (10001750.0 * 65536.0 * 65536.0)
         PlaneLon = playerLongitude.Value * 360.0 / (65536.0 * 65536.0 * 65536.0 * 65536.0)
-        Dim playerGS_MPS As Integer = groundSpeed.Value / 33712 ' knots
+        Dim playerGS_KTS As Integer = groundSpeed.Value / 33712 ' knots
         Dim playerAltitudeMSL As Long = playerAltitude.Value / 1309102661 'feet
         Dim simRateNow As Integer = simRate.Value / 256
         Dim playerASI As Integer = indicatedAirSpeed.Value / 128 'knots
@@ -520,8 +520,8 @@ Public Class Form1
             ' Check for speeding and simcrashed in MSFS
             ' These conditions can cause the program to crash
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            playerGS_MPS = groundSpeed.Value / 33712
-            If playerGS_MPS > 35 Then
+            playerGS_KTS = groundSpeed.Value / 33712
+            If playerGS_KTS > 35 Then
                 statusmesg.Value = "#####>>>  CHECK ACARS   <<<#####"
                 statuscomd.Value = 20
             Else
@@ -598,18 +598,18 @@ Public Class Form1
 
         ElseIf Phase = 1 Then ' Taxi Out
 
-            If playerGS_MPS >= taxi1 Then
-                taxi2 = playerGS_MPS
+            If playerGS_KTS >= taxi1 Then
+                taxi2 = playerGS_KTS
             Else
                 If taxi2 > omaxtaxi Then omaxtaxi = taxi2
             End If
-            taxi1 = playerGS_MPS
+            taxi1 = playerGS_KTS
 
             If onGround.Value = 0 Then   ' takeoff
                 taxi1 = CInt(taxi2 = -1)
                 log("Max taxi speed: " + omaxtaxi.ToString("f1"), True)
 
-                TakeoffKTS = playerGS_MPS
+                TakeoffKTS = playerGS_KTS
                 TakeoffFlaps = playerFlaps.Value / playerFlapsDetent.Value
                 log("Takeoff speed : " & TakeoffKTS & " KTS" + " / " + "Flap" + TakeoffFlaps.ToString, True)
                 TimeOff = Now
@@ -687,7 +687,7 @@ Public Class Form1
                 If HDG1 < 0 Then HDG1 = HDG1 + 360
 
                 If (logCount Mod 101) = 0 Then
-                    log("msl:" & playerAltitudeMSL & " gs:" & playerGS_MPS & " tc:" + Int(HDG1).ToString() + " w:" + wxWindDR1.ToString("000") + wxWindspd1.ToString("00"), True)
+                    log("msl:" & playerAltitudeMSL & " gs:" & playerGS_KTS & " tc:" + Int(HDG1).ToString() + " w:" + wxWindDR1.ToString("000") + wxWindspd1.ToString("00"), True)
                 End If
 
                 Dim wxcompX As Double = -wxWindspd1 * Math.Sin((2 * Math.PI * wxWindDR1) / 360)
@@ -768,9 +768,9 @@ Public Class Form1
                 If playerAltitudeAGL <= 30 Then
                     If tag_flag = 0 Then
                         LandingFPS = Math.Abs(playerVerticalSpeed)
-                        LandingKTS = playerGS_MPS
+                        LandingKTS = playerGS_KTS
                     End If
-                    log("kts,fpm:" & playerGS_MPS & "," & playerVerticalSpeed, False)
+                    log("kts,fpm:" & playerGS_KTS & "," & playerVerticalSpeed, False)
                 End If
 
                 lso_count += 1
@@ -786,7 +786,7 @@ Public Class Form1
 
         ElseIf Phase = 6 Then           ' Decelerate
             If onGround.Value = 1 Then
-                If playerGS_MPS <= 80 Then
+                If playerGS_KTS <= 80 Then
                     LatStop = PlaneLat
                     LonStop = PlaneLon
 
@@ -813,13 +813,13 @@ Public Class Form1
         ElseIf Phase = 7 Then       ' Rollout complete - end flight
 
             If dmaxtaxi = 0 Then
-                If playerGS_MPS <= 5 Or DateDiff(DateInterval.Second, TimeOn, Now) > 60 Then
+                If playerGS_KTS <= 5 Or DateDiff(DateInterval.Second, TimeOn, Now) > 60 Then
                     dmaxtaxi = 1
-                    log("dest taxi trigger: gskts=" & playerGS_MPS & ", elapsed=" & DateDiff(DateInterval.Second, TimeOn, Now), False)
+                    log("dest taxi trigger: gskts=" & playerGS_KTS & ", elapsed=" & DateDiff(DateInterval.Second, TimeOn, Now), False)
                 End If
             Else
-                If playerGS_MPS > dmaxtaxi Then
-                    dmaxtaxi = playerGS_MPS
+                If playerGS_KTS > dmaxtaxi Then
+                    dmaxtaxi = playerGS_KTS
                 End If
             End If
 
@@ -938,34 +938,34 @@ Public Class Form1
                     loglat(logCount) = PlaneLat
                     loglon(logCount) = PlaneLon
                     logmsl(logCount) = playerAltitudeMSL
-                    logkts(logCount) = playerGS_MPS
+                    logkts(logCount) = playerGS_KTS
                     logCount += 1
                 End If
             End If
 
-            ' build eta string 
-            Dim eta1 As Double = 0.0
-            eta1 = DateDiff(DateInterval.Second, TimeOut, Now)
+            ' build elapsed time string 
+            Dim elapsed As Double = 0.0
+            elapsed = DateDiff(DateInterval.Second, TimeOut, Now)
 
-            If eta1 >= 3600 Then
+            If elapsed >= 3600 Then
 
-                Dim eta_hrs As Long = Int(eta1 / 3600)
-                Dim eta_min As Long = Int((eta1 - (3600 * eta_hrs)) / 60)
+                Dim elapsed_hrs As Long = Int(elapsed / 3600)
+                Dim elapsed_min As Long = Int((elapsed - (3600 * elapsed_hrs)) / 60)
 
-                tssETime.Text = eta_hrs.ToString + "h " + eta_min.ToString + "m"
+                tssETime.Text = elapsed_hrs.ToString + "h " + elapsed_min.ToString + "m"
 
-            ElseIf eta1 >= 60 Then
+            ElseIf elapsed >= 60 Then
 
-                Dim eta_min As Long = Int(eta1 / 60)
-                Dim eta_sec As Long = Int(eta1 - (60 * eta_min))
+                Dim elapsed_min As Long = Int(elapsed / 60)
+                Dim elapsed_sec As Long = Int(elapsed - (60 * elapsed_min))
 
-                tssETime.Text = eta_min.ToString("00") + ":" + eta_sec.ToString("00")
+                tssETime.Text = elapsed_min.ToString("00") + ":" + elapsed_sec.ToString("00")
 
             Else
 
-                Dim eta_sec As Long = Int(eta1)
+                Dim elapsed_sec As Long = Int(elapsed)
 
-                tssETime.Text = eta_sec.ToString("00")
+                tssETime.Text = elapsed_sec.ToString("00")
 
             End If
 
