@@ -1504,71 +1504,71 @@ Public Class Form1
 
     Private Sub lsoReport()
 
-        Dim LSO_VSPEED As Double
-        Dim LSO_disp As Double
-        Dim LSO_alt As Double
-        Dim LSO_disp_gs As Double
+        Dim gs_disp_ar As Double
+        Dim gs_disp_ic As Double
+        Dim gs_disp_im As Double
+        Dim gs_disp_x As Double
         Dim counter As Long
         Dim glide_slope As Double
         Dim gs_disp As Double
 
         Dim BASELINEDIST As Double
-        Dim BASELINEPOINTS As Double
+        Dim BASELINEHEIGHT As Double
 
         BASELINEDIST = 6076 * CalcDist(LatStart, LonStart, LatLand, LonLand)
-        BASELINEPOINTS = lsoRAStart - lsoRAStop
+        BASELINEHEIGHT = lsoRAStart - lsoRAStop
 
         ' G-slope calc
 
-        Dim GSLOPE As Double = BASELINEPOINTS / BASELINEDIST
+        Dim GSLOPE As Double = BASELINEHEIGHT / BASELINEDIST
         glide_slope = Math.Atan(GSLOPE) * (180 / Math.PI)
 
         counter = 1
         For counter = 1 To lso_count
             BASELINEDIST = 6076 * CalcDist(lso_lat(counter), lso_lon(counter), LatLand, LonLand)
-            BASELINEPOINTS = lso_radalt(counter) - lsoRAStop
-            If BASELINEDIST > 0 And BASELINEPOINTS >= 0 Then
+            BASELINEHEIGHT = lso_radalt(counter) - lsoRAStop
+            If BASELINEDIST > 0 And BASELINEHEIGHT >= 0 Then
 
-                GSLOPE = BASELINEPOINTS / BASELINEDIST
+                GSLOPE = BASELINEHEIGHT / BASELINEDIST
                 glide_slope = Math.Atan(GSLOPE) * (180 / Math.PI)
                 gs_disp = (glide_slope) - (0.0615 + (3530 / BASELINEDIST))
 
             End If
-            If BASELINEDIST >= 3750 Then LSO_disp_gs = gs_disp
-            If BASELINEDIST >= 2250 Then LSO_alt = gs_disp
-            If BASELINEDIST >= 1050 Then LSO_disp = gs_disp
-            If BASELINEDIST >= 550 Then LSO_VSPEED = gs_disp
+            If BASELINEDIST >= 3750 Then gs_disp_x = gs_disp
+            If BASELINEDIST >= 2250 Then gs_disp_im = gs_disp
+            If BASELINEDIST >= 1050 Then gs_disp_ic = gs_disp
+            If BASELINEDIST >= 550 Then gs_disp_ar = gs_disp
         Next
 
         Dim score_disp As Double
         Dim LSOSummary As String
         Dim summarydisp As Double
-        Dim lso3 As Integer
+        Dim lsoNumber As Integer
 
         LSOSummary = ""
 
-        score_disp = 4.12 - LSO_disp_gs
+        score_disp = 4.12 - gs_disp_x
         If score_disp > 0.375 Then LSOSummary = LSOSummary + "LOX "
         If score_disp < -0.375 Then LSOSummary = LSOSummary + "HIX "
 
-        score_disp = 4.12 - LSO_alt
+        score_disp = 4.12 - gs_disp_im
         If score_disp > 0.375 Then LSOSummary = LSOSummary + "LOIM "
         If score_disp < -0.375 Then LSOSummary = LSOSummary + "HIIM "
 
-        score_disp = 4.12 - LSO_disp
+        score_disp = 4.12 - gs_disp_ic
         If score_disp > 0.375 Then LSOSummary = LSOSummary + "LOIC "
         If score_disp < -0.375 Then LSOSummary = LSOSummary + "HIIC "
 
-        score_disp = 4.12 - LSO_VSPEED
+        score_disp = 4.12 - gs_disp_ar
         If score_disp > 0.375 Then LSOSummary = LSOSummary + "LOAR "
         If score_disp < -0.375 Then LSOSummary = LSOSummary + "HIAR "
 
         ' calculate worst case deviation
 
-        Dim dev_a As Double = Math.Abs(4.12 - LSO_disp_gs)
-        Dim dev_b As Double = Math.Abs(4.12 - LSO_alt)
-        Dim dev_c As Double = Math.Abs(4.12 - LSO_disp)
-        Dim dev_d As Double = Math.Abs(4.12 - LSO_VSPEED)
+        Dim dev_a As Double = Math.Abs(4.12 - gs_disp_x)
+        Dim dev_b As Double = Math.Abs(4.12 - gs_disp_im)
+        Dim dev_c As Double = Math.Abs(4.12 - gs_disp_ic)
+        Dim dev_d As Double = Math.Abs(4.12 - gs_disp_ar)
 
         summarydisp = dev_a
         If dev_b > summarydisp Then summarydisp = dev_b
@@ -1577,7 +1577,7 @@ Public Class Form1
 
         ' Assign quality per Optical ACI sliding scale
         Randomize()
-        lso3 = Int(Rnd() * 4 + 1)
+        lsoNumber = Int(Rnd() * 4 + 1)
         ' Return Quality and LSO number
         Dim grd As String = ""
         Dim scr As String = ""
@@ -1585,31 +1585,31 @@ Public Class Form1
         If summarydisp > 1 Then
             grd = "C"
             scr = "1"
-            lso3 = 1
-            If Rnd() < 0.5 Then lso3 = 4
+            lsoNumber = 1
+            If Rnd() < 0.5 Then lsoNumber = 4
         End If
         If summarydisp > 0.75 And summarydisp <= 1 Then
             grd = "-"
             scr = "2"
-            lso3 = 1
-            If Rnd() < 0.5 Then lso3 = 4
+            lsoNumber = 1
+            If Rnd() < 0.5 Then lsoNumber = 4
         End If
         If summarydisp > 0.375 And summarydisp <= 0.75 Then
             grd = "(OK)"
             scr = "3"
-            lso3 = 2
-            If Rnd() < 0.5 Then lso3 = 3
+            lsoNumber = 2
+            If Rnd() < 0.5 Then lsoNumber = 3
         End If
         If summarydisp > 0.067 And summarydisp <= 0.375 Then
             grd = "OK"
             scr = "4"
-            lso3 = 2
-            If Rnd() < 0.5 Then lso3 = 3
+            lsoNumber = 2
+            If Rnd() < 0.5 Then lsoNumber = 3
         End If
         If summarydisp <= 0.067 Then
             grd = "_OK_"
             scr = "5"
-            lso3 = 2
+            lsoNumber = 2
         End If
 
         ' build review strings
@@ -1618,7 +1618,7 @@ Public Class Form1
 
         Dim daynightx As String = "1"
         If timeOfDay.Value = 3 Then daynightx = "3"
-        log("CASE " + daynightx + ": " + grd + " /" & lso3 & " " + Trim(LSOSummary), True)
+        log("CASE " + daynightx + ": " + grd + " /" & lsoNumber & " " + Trim(LSOSummary), True)
 
     End Sub
 
