@@ -313,10 +313,10 @@ Public Class Form1
         WebBrowser1.Refresh()
         Application.DoEvents()
 
-        ' 13 Jul 2017 - Format updater string
+        ' 13 Jul 2017 - Format user query string
         Dim aircraftStr As String = aircraftTitle.Value
-        Dim updateURL As String
-        updateURL = urlUserQuery _
+        Dim userQueryURL As String
+        userQueryURL = urlUserQuery _
             + "?user=" + UserName _
             + "&pass=" + UserPass _
             + "&auth=" + urlAuth _
@@ -324,7 +324,7 @@ Public Class Form1
             + "&lat=" & PlaneLat _
             & "&lon=" & PlaneLon _
             & "&eqpt=" + aircraftStr
-        WebBrowser1.Navigate(updateURL)
+        WebBrowser1.Navigate(userQueryURL)
 
         Dim TestTimer As Date = Now()
 
@@ -1361,7 +1361,7 @@ Public Class Form1
         '    total logged hours for this pilot
         'Set up read stream
         Dim sreader As System.IO.StreamReader
-        Dim ff As String = "", ln As String, cellsrc() As String
+        Dim prevFlightDate As String = "", ln As String, cellsrc() As String
         Dim totalbh_i As Double
         Dim totalnm_i As Double
         Dim legs As Long
@@ -1385,7 +1385,7 @@ Public Class Form1
             cellsrc = ln.Split("|"c)
 
             If cellsrc.Length > 2 Then
-                ff = cellsrc(0)
+                prevFlightDate = cellsrc(0)
                 totalbh_i += Val(cellsrc(1))
                 totalnm_i += Val(cellsrc(2))
             End If
@@ -1397,7 +1397,7 @@ Public Class Form1
 
         sreader.Close()
 
-        log("Previous flight: " + ff, True)
+        log("Previous flight: " + prevFlightDate, True)
         log(legs & " flights, " + totalbh_i.ToString("f0") + " hours, " + totalnm_i.ToString("f0") + " NM", True)
 
     End Sub
@@ -1771,7 +1771,7 @@ Public Class Form1
         Dim EndDateTime As Date
         Dim SpanDateTime As TimeSpan
         Dim miDateTime As Long
-        Dim ogwii As Double
+        Dim MILdiff As Double
 
         Dim sim As String
 
@@ -1797,7 +1797,7 @@ Public Class Form1
 
         If txtPirep.Text = "Comments (optional):" Then Me.txtPirep.Text = "none"
 
-        ogwii = WeightTakeoff - WeightLanding - FuelUsed
+        MILdiff = WeightTakeoff - WeightLanding - FuelUsed
 
         Dim StartDate As String
         StartDate = Format(Now.Month, "00").ToString + "/" + Format(Now.Day, "00").ToString + "/" + Now.Year.ToString
@@ -1858,8 +1858,8 @@ Public Class Form1
         datastr = datastr + "&payload=" + PlanePayload_Local.ToString("f0").Replace(",", ".")
         datastr = datastr + "&takeoffLBS=" + WeightTakeoff.ToString("f0").Replace(",", ".")
 
-        If ogwii < 0 Then ogwii = 0
-        datastr = datastr + "&MILdiffLBS=" + ogwii.ToString("f0").Replace(",", ".")
+        If MILdiff < 0 Then MILdiff = 0
+        datastr = datastr + "&MILdiffLBS=" + MILdiff.ToString("f0").Replace(",", ".")
 
         Dim atcStr As String
         atcStr = "/" + atcIdentifier.Value + "/" + atcFlightNumber.Value + "/" + atcAirline.Value
@@ -2043,13 +2043,13 @@ Public Class Form1
     Private Sub tsLabel2_Click(sender As Object, e As EventArgs) Handles tsLabel2.Click
 
         ' sun altitude test
-        Dim salt1 As Double = sunalt(PlaneLat, PlaneLon, fsHourNow.Value, fsMinuteNow.Value)
+        Dim solarheight As Double = sunalt(PlaneLat, PlaneLon, fsHourNow.Value, fsMinuteNow.Value)
 
         log("Plane Lat= " & PlaneLat, True)
         log("Plane Lon= " & PlaneLon, True)
         log("HourUT= " & fsHourNow.Value, True)
         log("minuteUT= " & fsMinuteNow.Value, True)
-        log("Solar Altitude= " & salt1, True)
+        log("Solar Altitude= " & solarheight, True)
 
     End Sub
 
@@ -2062,7 +2062,7 @@ Public Class Form1
 
         Dim pl() As System.Diagnostics.Process
         Dim p As System.Diagnostics.Process
-        Dim wn As String ' windowname
+        Dim fileDescription As String
         Dim numInstances As Integer
 
         numInstances = 0
@@ -2072,8 +2072,8 @@ Public Class Form1
             For Each p In pl
                 If p.ProcessName <> "" Then
                     Try
-                        wn = FileVersionInfo.GetVersionInfo(p.MainModule.FileName).FileDescription
-                        If wn = "fsACARS" Then numInstances += 1
+                        fileDescription = FileVersionInfo.GetVersionInfo(p.MainModule.FileName).FileDescription
+                        If fileDescription = "fsACARS" Then numInstances += 1
                     Catch ex As Exception
                         Console.WriteLine(ex.Message)
                     End Try
