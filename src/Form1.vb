@@ -314,7 +314,6 @@ Public Class Form1
         Application.DoEvents()
 
         ' 13 Jul 2017 - Format user query string
-        Dim aircraftStr As String = aircraftTitle.Value
         Dim userQueryURL As String
         userQueryURL = urlUserQuery _
             + "?user=" + UserName _
@@ -323,7 +322,7 @@ Public Class Form1
             + "&ver=" + appVersion _
             + "&lat=" & PlaneLat _
             & "&lon=" & PlaneLon _
-            & "&eqpt=" + aircraftStr
+            & "&eqpt=" + aircraftTitle.Value
         WebBrowser1.Navigate(userQueryURL)
 
         Dim TestTimer As Date = Now()
@@ -699,7 +698,6 @@ Public Class Form1
                 wind_n += 1
 
                 Dim h_x_comp As Array = windCompx(HDG1, wxWindDR1, wxWindspd1)
-                Dim htx As Double = h_x_comp(1)
                 wind_htx_sum += h_x_comp(1)
 
             End If
@@ -903,7 +901,6 @@ Public Class Form1
         Else
             log("prevlatlon filter ok", False)
         End If
-        Dim vfps3600 As Double = dst * 3600
         ActualNM += dst
         If (dst > 0.5) Then
             log("non-normal movement: " + dst.ToString("f1") + " NM", True)
@@ -1231,7 +1228,7 @@ Public Class Form1
             End If
 
             Me.Text = OrgName + " ACARS"
-            tsLabel2.Text = "Version 2.97"
+            tsLabel2.Text = "Version " + appVersion
         Else
             log("Invalid registration authentication", True)
             If OrgPass = "CREATE" Then log(testSignature, False)
@@ -1346,7 +1343,7 @@ Public Class Form1
     Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click
 
         If OrgURL = "" Then
-            Process.Start("http://flightlog.example/check4update.php?version=2.97")
+            Process.Start("http://flightlog.example/check4update.php?version=" + appVersion)
         Else
             Process.Start(OrgURL)
         End If
@@ -1369,9 +1366,6 @@ Public Class Form1
         totalbh_i = 0.0
         totalnm_i = 0.0
         legs = 0
-
-        Dim x As Short
-        x = 0
 
         Try
             sreader = New System.IO.StreamReader("mylogbook.txt")
@@ -1523,7 +1517,6 @@ Public Class Form1
         Dim GSLOPE As Double = BASELINEHEIGHT / BASELINEDIST
         glide_slope = Math.Atan(GSLOPE) * (180 / Math.PI)
 
-        counter = 1
         For counter = 1 To lso_count
             BASELINEDIST = 6076 * CalcDist(lso_lat(counter), lso_lon(counter), LatLand, LonLand)
             BASELINEHEIGHT = lso_radalt(counter) - lsoRAStop
@@ -1651,11 +1644,8 @@ Public Class Form1
         WebBrowser1.Refresh()
         Application.DoEvents()
 
-        Dim ver As String
-
         ' 12 Jul 2018 version check - 2.98
         ' 18 June 2018 - version increment 2.97
-        ver = appVersion
 
 
         WebBrowser1.Navigate("http://flightlog.example/update/index.php?v=" + appVersion)
@@ -1804,9 +1794,6 @@ Public Class Form1
 
         If PauseCount > 900 Then BlockTime = BlockTime - PauseCount / 3600
 
-        ' Assign total payload to variable...
-        Dim PlanePayload_Local = PlanePayload
-
         ' Capture Total Fuel variable
         Dim Total_Fuel_Local = WeightTakeoff - WeightLanding
 
@@ -1848,14 +1835,14 @@ Public Class Form1
         datastr = datastr + "&simrate=" & SimCount
         datastr = datastr + "&refuel=" & RefuelFlag
         datastr = datastr + "&nofuel=" & ZeroFuel
-        datastr = datastr + "&version=2.97"
+        datastr = datastr + "&version=" + appVersion
         datastr = datastr + "&pirep=" + Uri.EscapeDataString(txtPirep.Text)
         datastr = datastr + "&auth=" + urlAuth
 
         datastr = datastr + "&timoday=" + DayNight
 
         datastr = datastr + "&landingLBS=" + WeightLanding.ToString("f0").Replace(",", ".")
-        datastr = datastr + "&payload=" + PlanePayload_Local.ToString("f0").Replace(",", ".")
+        datastr = datastr + "&payload=" + PlanePayload.ToString("f0").Replace(",", ".")
         datastr = datastr + "&takeoffLBS=" + WeightTakeoff.ToString("f0").Replace(",", ".")
 
         If MILdiff < 0 Then MILdiff = 0
@@ -1910,7 +1897,7 @@ Public Class Form1
         ' add gmax
         datastr = datastr + "&gmax=" + gmax.ToString("f2")
         datastr = datastr + "&gmin=" + gmin.ToString("f2")
-        log("G: " + gmin.ToString("f2") + " to " + gmax.ToString("f2"), "true")
+        log("G: " + gmin.ToString("f2") + " to " + gmax.ToString("f2"), True)
 
         datastr = datastr + "&takeoffHWC=" + TakeoffHWC.ToString("f1")
         datastr = datastr + "&takeoffXWC=" + TakeoffXWC.ToString("f1")
