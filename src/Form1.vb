@@ -2098,7 +2098,7 @@ Public Class Form1
 
     End Function
 
-    Private Function bonvoyage()
+    Private Sub bonvoyage()
 
         Dim rc As Integer
         Dim words(40) As String
@@ -2131,7 +2131,7 @@ Public Class Form1
         log(words(rc), True)
         log("Have a good flight!  :)", True)
 
-    End Function
+    End Sub
 
     Private Function sunalt(ByVal geolat As Double, ByVal geolon As Double, ByVal hourUTC As Integer, ByVal minuteUTC As Integer) As Double
 
